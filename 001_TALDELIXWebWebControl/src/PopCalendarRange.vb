@@ -142,6 +142,13 @@ Partial Public Class RangeFrom
     Inherits Range
 
     ''' <summary>
+    ''' A new range is unset: it starts with the empty date, so its ToString is "".
+    ''' </summary>
+    Public Sub New()
+        MyBase.New(Nothing)
+    End Sub
+
+    ''' <summary>
     ''' Shadowed only to give the designer a different default for the lower bound; storage
     ''' stays in Range.
     ''' </summary>
@@ -164,6 +171,13 @@ Partial Public Class RangeTo
     Inherits Range
 
     ''' <summary>
+    ''' A new range is unset: it starts with the empty date, so its ToString is "".
+    ''' </summary>
+    Public Sub New()
+        MyBase.New(Nothing)
+    End Sub
+
+    ''' <summary>
     ''' Shadowed only to give the designer a different default for the upper bound; storage
     ''' stays in Range.
     ''' </summary>
@@ -179,6 +193,21 @@ Partial Public Class RangeTo
         End Set
     End Property
 
+End Class
+
+''' <summary>
+''' Property grid converter of a range: it expands the range into its properties and accepts
+''' text, which the subclasses turn into a range.
+''' </summary>
+Friend Class ConvertDate
+    Inherits ExpandableObjectConverter
+
+    Public Overrides Function CanConvertFrom(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal sourceType As System.Type) As Boolean
+        If sourceType.Equals(GetType(System.String)) Then
+            Return True
+        End If
+        Return MyBase.CanConvertFrom(context, sourceType)
+    End Function
 End Class
 
 Friend Class ConvertDateFrom
