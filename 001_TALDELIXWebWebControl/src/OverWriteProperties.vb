@@ -258,7 +258,7 @@ Public Class OverWriteProperties
                 If _OverWrite = 1 OrElse Not _Calendar.ShowWeekend Then
                     _Calendar.ShowWeekend = Str2Bool(_Calendar.ShowWeekend, strNodeValue)
                 End If
-            ElseIf strNodeName = "showweekbumber" Then
+            ElseIf strNodeName = "showweeknumber" Then
                 If _OverWrite = 1 OrElse Not _Calendar.ShowWeekNumber Then
                     _Calendar.ShowWeekNumber = Str2Bool(_Calendar.ShowWeekNumber, strNodeValue)
                 End If
@@ -409,7 +409,7 @@ Public Class OverWriteProperties
         ArrayValues = "buttons1,buttons2,buttons3,buttons4".Split(","c)
         For idx As Integer = 0 To ArrayValues.Length - 1
             If _StrValue.ToLower = ArrayValues(idx) Then
-                Return CType(ArrayList(0), String)
+                Return CType(ArrayList(idx), String)
             End If
         Next idx
 

@@ -2015,6 +2015,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
             End If
 
             If Not _BufferControl Then
+                If _ClearErrorMessage Then _ErrorMessage = ""
                 If _ValidateControl IsNot Nothing Then
                     _ValidateControl.ErrorMessage = _ErrorMessage
                     _ValidateControl.Text = _textMessage

@@ -1,0 +1,9 @@
+<%@ Page Language="C#" Inherits="TALDELIX.Web.WebControl.Tests.OverWritePage" %>
+<%@ Register Assembly="TALDELIX.Web.WebControl.PopCalendar.Net.2008" Namespace="TALDELIX.Web.WebControl" TagPrefix="tdx" %>
+<html><body><form id="form1" runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server" />
+<asp:TextBox ID="TextBox1" runat="server" />
+<tdx:PopCalendar ID="PopCalendar1" runat="server" Control="TextBox1" Separator="." TodayText="Now" />
+<tdx:PopCalendarMessageContainer ID="Container1" runat="server" Calendar="PopCalendar1" CenterText="true" />
+<asp:Label ID="Result" runat="server" />
+</form></body></html>
