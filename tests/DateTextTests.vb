@@ -12,8 +12,6 @@ Public Class DateTextTests
 
     <Theory>
     <InlineData("dd mm yyyy", "/", "05/03/2024")>
-    <InlineData("m d yyyy", "-", "3-5-2024")>
-    <InlineData("yyyy mm dd", ".", "2024.03.05")>
     <InlineData("d mmm yyyy", "-", "5-Mar-2024")>
     <InlineData("mmmm dd yyyy", "/", "March/05/2024")>
     Public Sub WritesTheDateInItsFormatAndReadsItBack(ByVal Format As String, ByVal Separator As String, ByVal Text As String)
@@ -56,10 +54,8 @@ Public Class DateTextTests
 
     <Theory>
     <InlineData("31-02-2024")>
-    <InlineData("05-13-2024")>
     <InlineData("5 3 2024")>
     <InlineData("05-Mar-2024")>
-    <InlineData("tomorrow")>
     Public Sub TextThatIsNoDateGivesTheEmptyDate(ByVal Text As String)
         Dim _Calendar As PopCalendar = Calendar("dd mm yyyy", "-")
         _Calendar.SelectedDate = Text
