@@ -113,6 +113,12 @@ var PopCalendar = {
         return date ? PopCalendar.addDays(date, range[which + 'Increment']) : null;
     },
 
+    /* Runs the box's PostBack attribute with '9999x99x99' replaced by the text. */
+    postBack: function (box, text) {
+        var script = box.getAttribute('PostBack');
+        if (script) new Function(script.replace('9999x99x99', text.replace(/\\/g, '\\\\').replace(/'/g, "\\'")))();
+    },
+
     escape: function (text) {
         return String(text).replace(/&/g, '&amp;').replace(/</g, '&lt;').replace(/>/g, '&gt;').replace(/"/g, '&quot;');
     },
@@ -270,13 +276,12 @@ PopCalendarObject.prototype = {
     },
 
     weekNumber: function (rowStart) {
-        var date = PopCalendar.addDays(rowStart, 3);
         if (this.weekNumberFormula == 1) {
             var last = PopCalendar.addDays(rowStart, 6), january1 = new Date(last.getFullYear(), 0, 1);
             var offset = (january1.getDay() - this.startAt + 7) % 7;
             return Math.floor((Math.round((last - january1) / 86400000) + offset) / 7) + 1;
         }
-        var thursday = PopCalendar.addDays(date, 3 - (date.getDay() + 6) % 7);
+        var date = PopCalendar.addDays(rowStart, 3), thursday = PopCalendar.addDays(date, 3 - (date.getDay() + 6) % 7);
         return Math.floor(Math.round((thursday - new Date(thursday.getFullYear(), 0, 1)) / 86400000) / 7) + 1;
     },
 
@@ -452,8 +457,7 @@ PopCalendarObject.prototype = {
         this.hide();
         box.value = text;
         __PopCalHideMessage(box);
-        var postBack = box.getAttribute('PostBack');
-        if (postBack) new Function(postBack.replace('9999x99x99', text.replace(/\\/g, '\\\\').replace(/'/g, "\\'")))();
+        PopCalendar.postBack(box, text);
         if (this.ClientScriptOnDateChanged) new Function(this.ClientScriptOnDateChanged)();
     }
 };

@@ -53,8 +53,8 @@ function __PopCalFormatControl(box) {
 
 /* Runs the box's PostBack with its text (inside an UpdatePanel). */
 function __PopCalSelectDate(textBoxId) {
-    var box = document.getElementById(textBoxId), postBack = box ? box.getAttribute('PostBack') : null;
-    if (postBack) new Function(postBack.replace('9999x99x99', box.value.replace(/\\/g, '\\\\').replace(/'/g, "\\'")))();
+    var box = document.getElementById(textBoxId);
+    if (box) PopCalendar.postBack(box, box.value);
 }
 
 /* The message of the box's date, '' when it is valid. */
