@@ -141,6 +141,8 @@ Public Class DesignTimeTests
         Assert.Equal("TextBox1", _Grid.Edit(_Calendar, "Control", "", "TextBox1"))
         Assert.Equal("|TextBox1|TextBox2", String.Join("|", _Grid.Shown))
         Assert.Equal("TextBox2", _Grid.Edit(_Calendar.From, "Control", "", "TextBox2"))
+        ' Closing the list with no pick keeps a value that the list does not hold.
+        Assert.Equal("TextBox9", _Grid.Edit(_Calendar, "Control", "TextBox9", Nothing))
 
         Assert.Equal("PopCalendar1", _Grid.Edit(New PopCalendarMessageContainer, "Calendar", "", "PopCalendar1"))
         Assert.Equal("|PopCalendar1", String.Join("|", _Grid.Shown))

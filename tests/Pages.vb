@@ -134,3 +134,15 @@ Public Class OverWritePage
             ";WrapText=" & _Container.WrapText & ";CenterText=" & _Container.CenterText & ";"
     End Sub
 End Class
+
+''' <summary>
+''' Points every calendar of the application at its own Scripts folder, as a site does in code.
+''' </summary>
+Public Class CustomPathPage
+    Inherits Page
+
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        PopCalendar.JavaScriptCustomPath = "~/Scripts"
+    End Sub
+End Class

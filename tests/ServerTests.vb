@@ -58,6 +58,15 @@ Public Class ServerTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ATildeInTheCustomPathStandsForTheApplicationFolder()
+        ' JavaScriptCustomPath is shared by the whole application, so this page gets a site of its own.
+        Dim _Html As String = New Site().GetPage("CustomPath.aspx")
+        Assert.Contains("<script src=""/Scripts/PopCalendarAjaxNet.js""", _Html)
+        Assert.Contains("<img src='/Scripts/Calendar.gif'", _Html)
+        Assert.Contains("<link href=""/Scripts/CSS/Classic.css""", _Html)
+    End Sub
+
     <Theory>
     <InlineData("invalid", "xx", "", "Invalid Date")>
     <InlineData("required", "", "", "Date is Required")>

@@ -17,10 +17,12 @@ Friend Class CommonEditor
     ''' </summary>
     Dim edSvc As IWindowsFormsEditorService
     Private WithEvents _ListBox As ListBox
+    Private _ListBoxSize As System.Drawing.Size
 
     Public Sub New()
         _ListBox = New ListBox
         _ListBox.BorderStyle = BorderStyle.None
+        _ListBoxSize = _ListBox.Size
     End Sub
 
     Public Overrides Function EditValue( _
@@ -44,6 +46,8 @@ Friend Class CommonEditor
                         ' One ListBox is reused by every EditValue call, so items from the
                         ' previous property must be cleared first.
                         _ListBox.Items.Clear()
+                        ' Only the Culture list widens the box; the others open at its first size.
+                        _ListBox.Size = _ListBoxSize
 
                         If context.PropertyDescriptor.DisplayName = "Separator" Then
                             Items = PopCalendar.GetSeparator()
@@ -111,10 +115,10 @@ Friend Class CommonEditor
                         ' drop-down.
                         edSvc.DropDownControl(_ListBox)
 
-                        ' The value changes only when the list text differs from the current
-                        ' trimmed value. Re-picking the same entry returns the original
-                        ' object.
-                        If Not CType(value, String).Trim = _ListBox.Text.Trim Then
+                        ' The value changes only when an entry is picked and its text differs
+                        ' from the current trimmed value. Re-picking the same entry, or
+                        ' closing the list with no pick, returns the original object.
+                        If _ListBox.SelectedItem IsNot Nothing AndAlso Not CType(value, String).Trim = _ListBox.Text.Trim Then
                             value = _ListBox.SelectedItem
                         End If
 

@@ -1487,7 +1487,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
             End If
 
             If (Me.ErrorMessage.Length > 0) Then
-                _sbMessage.Append(" errormessage='" & Me.ErrorMessage & "'")
+                _sbMessage.Append(" errormessage='" & HttpUtility.HtmlAttributeEncode(Me.ErrorMessage) & "'")
             End If
 
             If Me.Display <> ValidatorDisplay.Static Then
@@ -2098,7 +2098,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
                     _sbScript.Append(Convert.ToChar(13))
                     _sbScript.Append("    alert('Unable to find script library """ & _RutaJavaScripts & "/PopCalendarAjaxNet.js"".\n\nTry placing this file manually');")
                     _sbScript.Append(Convert.ToChar(13))
-                    _sbScript.Append("else if((PopCalendar.majorVersion<" & _JSMajorVersion.ToString & ")||((PopCalendar.majorVersion=" & _JSMajorVersion.ToString & ")&&(PopCalendar.minorVersion<" & _JSMinorVersion.ToString(_JSCulture) & ")))")
+                    _sbScript.Append("else if((PopCalendar.majorVersion<" & _JSMajorVersion.ToString & ")||((PopCalendar.majorVersion==" & _JSMajorVersion.ToString & ")&&(PopCalendar.minorVersion<" & _JSMinorVersion.ToString(_JSCulture) & ")))")
                     _sbScript.Append(Convert.ToChar(13))
                     _sbScript.Append("    alert('This page uses an incorrect version of PopCalendarAjaxNet.js.\n\nThe page expects version " & _JSMajorVersion.ToString & "." & _JSMinorVersion.ToString("0.0", _JSCulture) & " or greater. The script library is ' + PopCalendar.majorVersion + '.' + PopCalendar.minorVersion + '.');")
                     _sbScript.Append(Convert.ToChar(13))
@@ -2106,7 +2106,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
                     _sbScript.Append(Convert.ToChar(13))
                     _sbScript.Append("    alert('Unable to find script library """ & _RutaJavaScripts & "/PopCalendarFunctionsAjaxNet.js"".\n\nTry placing this file manually');")
                     _sbScript.Append(Convert.ToChar(13))
-                    _sbScript.Append("else if((PopCalendarFunctions.majorVersion<" & _JSFMajorVersion.ToString & ")||((PopCalendarFunctions.majorVersion=" & _JSFMajorVersion.ToString & ")&&(PopCalendarFunctions.minorVersion<" & _JSFMinorVersion.ToString(_JSCulture) & ")))")
+                    _sbScript.Append("else if((PopCalendarFunctions.majorVersion<" & _JSFMajorVersion.ToString & ")||((PopCalendarFunctions.majorVersion==" & _JSFMajorVersion.ToString & ")&&(PopCalendarFunctions.minorVersion<" & _JSFMinorVersion.ToString(_JSCulture) & ")))")
                     _sbScript.Append(Convert.ToChar(13))
                     _sbScript.Append("    alert('This page uses an incorrect version of PopCalendarFunctionsjaxNet.js.\n\nThe page expects version " & _JSFMajorVersion.ToString & "." & _JSFMinorVersion.ToString("0.0", _JSCulture) & " or greater. The script library is ' + PopCalendarFunctions.majorVersion + '.' + PopCalendarFunctions.minorVersion + '.');")
                     _sbScript.Append(Convert.ToChar(13))
@@ -3006,8 +3006,8 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
     End Function
 
     ''' <summary>
-    ''' With _Root it returns the first path segment, e.g. "/App" for "/App/Pages/Form.aspx",
-    ''' which is used to expand "~". Otherwise it tries "/App", then "/App/Pages", and so on. It
+    ''' With _Root it returns the first path segment, e.g. "/App" for "/App/Pages/Form.aspx".
+    ''' Otherwise it tries "/App", then "/App/Pages", and so on. It
     ''' returns the first one under which PopCalendar2008\PopCalendarAjaxNet.js exists on disk,
     ''' with "/PopCalendar2008" appended. Errors from MapPath are ignored, and with no match the
     ''' result is "/PopCalendar2008".
@@ -3061,10 +3061,10 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
 
         If JavaScriptCustomPath.Trim <> "" Then
             _RutaJavaScripts = JavaScriptCustomPath.Trim
-            ' A leading "~" is replaced by the application's first path segment: "~/Scripts"
-            ' becomes "/App/Scripts".
+            ' A leading "~" is replaced by the application's path: "~/Scripts" becomes
+            ' "/App/Scripts", or "/Scripts" for an application at the site root.
             If _RutaJavaScripts.Chars(0) = "~"c Then
-                _RutaJavaScripts = GetVirtualPath(True) & _RutaJavaScripts.Substring(1)
+                _RutaJavaScripts = Me.Page.Request.ApplicationPath.TrimEnd("/"c) & _RutaJavaScripts.Substring(1)
             End If
         Else
             _RutaJavaScripts = GetVirtualPath(False)
@@ -3140,7 +3140,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
             If TypeOf _Container.Controls(i) Is PopCalendarMessageContainer Then
                 _MsgContainer = CType(_Container.Controls(i), PopCalendarMessageContainer)
                 If _MsgContainer.Calendar.Trim <> "" Then
-                    _Calendar = CType(Me.FindControl(_MsgContainer.Calendar.Trim), PopCalendar)
+                    _Calendar = TryCast(Me.FindControl(_MsgContainer.Calendar.Trim), PopCalendar)
                     If _Calendar IsNot Nothing Then
                         _Calendar._MessageContainer = _MsgContainer.ID
                         _Calendar._SetContainer = True

@@ -46,6 +46,7 @@ Public Class PopCalendarMessageContainer
                ' are replaced again at Load. The designer keeps the values from markup.
                OverWriteProperties.OverWriteMessageContainerProperties(Me)
            End If
+           MyBase.OnInit(e)
        End Sub
 
 
@@ -53,6 +54,7 @@ Public Class PopCalendarMessageContainer
            If Not Me.DesignMode Then
                OverWriteProperties.OverWriteMessageContainerProperties(Me)
            End If
+           MyBase.OnLoad(e)
        End Sub
 
 #End Region
@@ -451,12 +453,12 @@ Public Class PopCalendarMessageContainer
            If _Calendar <> "" Then
                ' FindControl searches this control's naming container, so the calendar must sit
                ' in the same naming container as this message container.
-               Dim c As PopCalendar = Me.FindControl(_Calendar)
+               Dim c As PopCalendar = TryCast(Me.FindControl(_Calendar), PopCalendar)
 
                If c IsNot Nothing Then
                    ' The text box ID held by the calendar is looked up from this control as well,
                    ' not from the calendar.
-                   Dim t As TextBox = Me.FindControl(c.Control)
+                   Dim t As TextBox = TryCast(Me.FindControl(c.Control), TextBox)
                    If t IsNot Nothing Then
                        ' A text box whose ID contains "_Buffer" never gets a message, even when
                        ' it is visible and enabled.
