@@ -35,11 +35,11 @@ Public Class OverWriteProperties
         ' Defaults (0) must run before forced values (1), so a forced value always wins over a
         ' default for the same property.
         For i As Integer = 0 To 1
-            InternarOverWriteCalendarProperties(_Calendar, i)
+            InternalOverWriteCalendarProperties(_Calendar, i)
         Next i
     End Sub
 
-    Private Sub InternarOverWriteCalendarProperties(ByVal _Calendar As PopCalendar, ByVal _OverWrite As Integer)
+    Private Sub InternalOverWriteCalendarProperties(ByVal _Calendar As PopCalendar, ByVal _OverWrite As Integer)
         Dim Index As Integer
         Dim xResult As XmlNode
         Dim ChildNode As XmlNode
@@ -319,11 +319,11 @@ Public Class OverWriteProperties
 
     Public Sub OverWriteMessageContainerProperties(ByVal _Container As PopCalendarMessageContainer)
         For i As Integer = 0 To 1
-            InternarOverWriteMessageContainerProperties(_Container, i)
+            InternalOverWriteMessageContainerProperties(_Container, i)
         Next i
     End Sub
 
-    Private Sub InternarOverWriteMessageContainerProperties(ByVal _Container As PopCalendarMessageContainer, ByVal _OverWrite As Integer)
+    Private Sub InternalOverWriteMessageContainerProperties(ByVal _Container As PopCalendarMessageContainer, ByVal _OverWrite As Integer)
         Dim Index As Integer
         Dim xResult As XmlNode
         Dim ChildNode As XmlNode
@@ -402,14 +402,14 @@ Public Class OverWriteProperties
 
     Private Function Str2Buttons(ByVal _ObjValue As String, ByVal _StrValue As String) As String
         Dim ArrayValues() As String
-        Dim ArrayList As ArrayList
+        Dim Buttons As ArrayList
 
-        ArrayList = PopCalendar.GetButtons
+        Buttons = PopCalendar.GetButtons
 
         ArrayValues = "buttons1,buttons2,buttons3,buttons4".Split(","c)
         For idx As Integer = 0 To ArrayValues.Length - 1
             If _StrValue.ToLower = ArrayValues(idx) Then
-                Return CType(ArrayList(idx), String)
+                Return CType(Buttons(idx), String)
             End If
         Next idx
 
@@ -418,7 +418,6 @@ Public Class OverWriteProperties
 
     Private Function Str2Enum(ByVal _ObjValue As Integer, ByVal _StrValue As String, ByVal _Enum As String) As Integer
         Dim ArrayValues() As String
-        Dim idxBreak As Integer
 
         ' Matching is against lowercased input, so each list must be written in lowercase.
         ArrayValues = _Enum.Split(","c)
@@ -426,8 +425,7 @@ Public Class OverWriteProperties
         Try
             For idx As Integer = 0 To ArrayValues.Length - 1
                 If _StrValue.ToLower = ArrayValues(idx) Then
-                    idxBreak = idx
-                    GoTo Break1
+                    Return idx
                 End If
             Next idx
         Catch ex As Exception
@@ -435,8 +433,6 @@ Public Class OverWriteProperties
 
         ' Reached when nothing in the list matches, and the current value is kept.
         Return _ObjValue
-Break1:
-        Return idxBreak
 
     End Function
 
@@ -494,8 +490,6 @@ Break1:
     ByVal _idx As Integer, _
     ByVal _OverWrite As Integer, _
     ByVal xPath As String) As XmlNode
-        Dim xReturn As New ArrayList
-
         ' Clearing the document here is what forces the reload below.
         If Not VerifyFileDateTime(_idx, _OverWrite) Then _Document(_idx, _OverWrite) = Nothing
 
@@ -528,10 +522,10 @@ Break1:
                 Dim oDoc As XmlElement = _Document(_idx, _OverWrite).DocumentElement
                 ' The path is absolute, so it is evaluated from the document root. The root
                 ' element must be TALDELIX.
-                Dim Node As XmlNodeList = oDoc.SelectNodes(xPath)
-                If Node.Count > 0 Then
+                Dim Nodes As XmlNodeList = oDoc.SelectNodes(xPath)
+                If Nodes.Count > 0 Then
                     ' Only the first matching element is used. Any later ones are ignored.
-                    Return Node(0)
+                    Return Nodes(0)
                 End If
             Catch ex As Exception
             End Try
