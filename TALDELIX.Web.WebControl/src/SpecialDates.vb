@@ -199,7 +199,7 @@ Public Class SpecialDates
                              ByVal _nodes As XmlNode)
         ' DateTime(1,1,1) equals the fallback Str2Date gets (Nothing), so a missing or bad
         ' date fails the check below.
-        Dim StrtDate As DateTime = New DateTime(1, 1, 1)
+        Dim StartDate As DateTime = New DateTime(1, 1, 1)
         Dim Interval As Integer = -100
         Dim Frequency As Integer = -100
         Dim Times As Integer = 0
@@ -213,7 +213,7 @@ Public Class SpecialDates
             keyName = key.Name.Trim.ToLower
             keyText = key.InnerText.Trim
             If keyName = "date" Then
-                StrtDate = Str2Date(Nothing, keyText)
+                StartDate = Str2Date(Nothing, keyText)
             ElseIf keyName = "interval" Then
                 Interval = Str2Int(-100, keyText)
             ElseIf keyName = "frequency" Then
@@ -225,7 +225,7 @@ Public Class SpecialDates
             End If
         Next
 
-        If StrtDate <= New DateTime(1, 1, 1) Then Exit Sub
+        If StartDate <= New DateTime(1, 1, 1) Then Exit Sub
         If Interval <= 0 Then Exit Sub
         If Frequency = -100 Then Exit Sub
         ' A missing times element keeps 0 and passes. An unparsable one gives -100 and drops
@@ -233,7 +233,7 @@ Public Class SpecialDates
         If Times < 0 Then Exit Sub
 
         FrequencyEnum = CType(Frequency, [PopCalendar].FrequencyEnum)
-        _Calendar.AddSpecialDay(StrtDate, Interval, FrequencyEnum, Times, Description)
+        _Calendar.AddSpecialDay(StartDate, Interval, FrequencyEnum, Times, Description)
     End Sub
 
     ''' <summary>
@@ -338,12 +338,12 @@ Public Class SpecialDates
     ''' stored one or cannot be read. Returns True otherwise, including when no path is set.
     ''' </summary>
     Private Function VerifyFileDateTime(ByVal _idx As Integer) As Boolean
-        Dim Date1 As DateTime
+        Dim WriteTime As DateTime
         If _XMLFile(_idx) <> "" Then
             Try
-                Date1 = File.GetLastWriteTime(_XMLFile(_idx))
-                If Date1 <> _FileDateTime(_idx) Then
-                    _FileDateTime(_idx) = Date1
+                WriteTime = File.GetLastWriteTime(_XMLFile(_idx))
+                If WriteTime <> _FileDateTime(_idx) Then
+                    _FileDateTime(_idx) = WriteTime
                     _Document(_idx) = Nothing
                     Return False
                 End If
@@ -357,7 +357,6 @@ Public Class SpecialDates
 
     Private Function ProcessXML(ByVal _idx As Integer, _
                                 ByVal xPath As String) As XmlNode
-        Dim results As New ArrayList()
         Dim root As XmlElement
         Dim matchnodes As XmlNodeList
         Dim ex As Exception
@@ -402,15 +401,15 @@ Public Class SpecialDates
         Dim Page As Page = _Control.Page
         ' The key is the physical site root, so all pages of one application share one slot.
         ' Slots are never released.
-        Dim TempFile As String = Page.MapPath("~") & "/TALDELIX.PopCalendar2008.Special.Days.xml"
+        Dim XMLFile As String = Page.MapPath("~") & "/TALDELIX.PopCalendar2008.Special.Days.xml"
         Dim Idx As Integer
 
         For Idx = 0 To 99
             If _XMLFile(Idx) = "" Then
-                _XMLFile(Idx) = TempFile
+                _XMLFile(Idx) = XMLFile
                 Return Idx
             End If
-            If _XMLFile(Idx).ToLower = TempFile.ToLower Then
+            If _XMLFile(Idx).ToLower = XMLFile.ToLower Then
                 Return Idx
             End If
         Next
