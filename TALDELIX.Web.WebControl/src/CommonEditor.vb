@@ -4,7 +4,7 @@ Imports System.Drawing.Design
 Imports System.Windows.Forms.Design
 Imports System.Windows.Forms
 
-#Region "Commomn Editor"
+#Region "Common Editor"
 ''' <summary>
 ''' Shared drop-down editor for string properties; the list it shows is picked by the property's
 ''' display name.
@@ -94,10 +94,9 @@ Friend Class CommonEditor
                             ' today's year-month-day the same as es-PA does. Cultures whose
                             ' default calendar numbers years or months differently are left
                             ' out.
-                            For Each invariant_ci As CultureInfo In CultureInfo.GetCultures(CultureTypes.SpecificCultures)
-                                Dim DateInfo As DateTime = Date.Today
-                                If DateInfo.ToString("yyyy-MM-dd", format_provider) = Date.Today.ToString("yyyy-MM-dd", invariant_ci) Then
-                                    Items.Add(invariant_ci.Name & " " & invariant_ci.DisplayName)
+                            For Each specific_ci As CultureInfo In CultureInfo.GetCultures(CultureTypes.SpecificCultures)
+                                If Date.Today.ToString("yyyy-MM-dd", format_provider) = Date.Today.ToString("yyyy-MM-dd", specific_ci) Then
+                                    Items.Add(specific_ci.Name & " " & specific_ci.DisplayName)
                                 End If
                             Next
                             Items.Sort()

@@ -4,7 +4,6 @@ Imports System.Web.UI
 Imports System.Drawing
 Imports System.Drawing.Design
 Imports System.ComponentModel.Design
-Imports TALDELIX.Web.WebControl.Design
 
 <ToolboxBitmap(GetType(PopCalendar), "TALDELIX.Web.WebControl.PopCalendarMessageContainer.bmp")> _
    <Designer(GetType(PopCalendarDesignerMessageContainer))> _
