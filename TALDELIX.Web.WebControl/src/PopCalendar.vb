@@ -126,7 +126,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
 
     ' Compatibility DotNet Version 1.1
     Private _MessageAlignment As MessageAlignmentEnum = MessageAlignmentEnum.UnderTextBoxControl
-    Private _Temporal As StringBuilder
+    Private _VisitedControls As StringBuilder
     Private _SetSelectedDate As Boolean = False
     '----------------------------------------------
 
@@ -135,7 +135,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
     Private _Visible As Boolean = True
     Private _Enabled As Boolean = True
     Private _CssClass As String = ""
-    Private __CssClass As String = ""
+    Private _EffectiveCssClass As String = ""
     Private _MsgCssClass As String = ""
     Private _RutaJavaScripts As String = ""
     Private _JSMajorVersion As Integer = 1
@@ -1431,9 +1431,9 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
 
                 Me.Page.ClientScript.RegisterExpandoAttribute(Me.ClientID, "errormessage", Me.ErrorMessage, True)
 
-                Dim _Dsip As ValidatorDisplay = Me.Display
-                If _Dsip <> ValidatorDisplay.Static Then
-                    Me.Page.ClientScript.RegisterExpandoAttribute(Me.ClientID, "display", PropertyConverter.EnumToString(GetType(ValidatorDisplay), _Dsip), False)
+                Dim _Display As ValidatorDisplay = Me.Display
+                If _Display <> ValidatorDisplay.Static Then
+                    Me.Page.ClientScript.RegisterExpandoAttribute(Me.ClientID, "display", PropertyConverter.EnumToString(GetType(ValidatorDisplay), _Display), False)
                 End If
 
                 If (Not Me.IsValid) Then
@@ -1526,15 +1526,15 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
         ''' </summary>
         Protected Overrides Function EvaluateIsValid() As Boolean
 
-            Dim _sText As String
-            Dim controlToValidate As String = ""
+            Dim _ControlID As String
+            Dim _ValidationValue As String = ""
 
-            _sText = Me.ControlToValidate
-            If (_sText.Length > 0) Then
-                controlToValidate = Me.GetControlValidationValue(_sText)
+            _ControlID = Me.ControlToValidate
+            If (_ControlID.Length > 0) Then
+                _ValidationValue = Me.GetControlValidationValue(_ControlID)
             End If
 
-            Return Me.OnServerValidate(controlToValidate)
+            Return Me.OnServerValidate(_ValidationValue)
 
         End Function
 
@@ -2330,7 +2330,7 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
                         _sbScript.Append("<script type='text/javascript'>")
                         _sbScript.Append("var " & _ClientID & "=PopCalendar.newCalendar('" & _ClientID & "');")
                         _sbScript.Append(_ClientID & ".imgDir='" & _ImgDir & "';")
-                        _sbScript.Append(_ClientID & ".CssClass='" & __CssClass & "Style';")
+                        _sbScript.Append(_ClientID & ".CssClass='" & _EffectiveCssClass & "Style';")
 
                         If _ClientScriptOnDateChanged.Trim <> "" Then
                             _sbScript.Append(_ClientID & ".ClientScriptOnDateChanged='" & _ClientScriptOnDateChanged.Trim & "';")
@@ -2915,24 +2915,24 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
     ''' Returns the list's own spelling, so a stored value is always one of the list entries
     ''' whatever casing was assigned.
     ''' </summary>
-    Private Function VerifyValueList(ByVal _v As String, ByVal _l As ArrayList, ByVal _d As Integer) As String
-        Return CStr(_l(GetValueFromList(_v, _l, _d)))
+    Private Function VerifyValueList(ByVal _Value As String, ByVal _List As ArrayList, ByVal _Default As Integer) As String
+        Return CStr(_List(GetValueFromList(_Value, _List, _Default)))
     End Function
 
     ''' <summary>
     ''' Case-insensitive position lookup. When nothing matches, the For loop ends with i equal
-    ''' to Count, and that is replaced by the default index _d. Example: "server &amp; client"
+    ''' to Count, and that is replaced by the default index _Default. Example: "server &amp; client"
     ''' against GetScriptsValidators gives 2, and an unknown "none" with default 2 also gives 2.
     ''' </summary>
-    Private Function GetValueFromList(ByVal _v As String, ByVal _l As ArrayList, ByVal _d As Integer) As Integer
+    Private Function GetValueFromList(ByVal _Value As String, ByVal _List As ArrayList, ByVal _Default As Integer) As Integer
         Dim i As Integer
-        For i = 0 To _l.Count - 1
-            If CStr(_l(i)).ToLower = _v.ToLower Then
+        For i = 0 To _List.Count - 1
+            If CStr(_List(i)).ToLower = _Value.ToLower Then
                 Exit For
             End If
         Next
-        If i > _l.Count - 1 Then
-            i = _d
+        If i > _List.Count - 1 Then
+            i = _Default
         End If
         Return i
     End Function
@@ -3080,11 +3080,11 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
         ' <path>/CSS/Blue.css, images in <path>/CSS/Blue_Images/, and client class
         ' "BlueStyle".
         If _CssClass.Trim = "" Then
-            __CssClass = "Classic"
+            _EffectiveCssClass = "Classic"
             _CssFile = _RutaJavaScripts & "/CSS/Classic.css"
             _ImgDir = _RutaJavaScripts & "/CSS/Classic_Images/"
         Else
-            __CssClass = _CssClass
+            _EffectiveCssClass = _CssClass
             _CssFile = _RutaJavaScripts & "/CSS/" & _CssClass & ".css"
             _ImgDir = _RutaJavaScripts & "/CSS/" & _CssClass & "_Images/"
         End If
@@ -3468,13 +3468,13 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
                 End If
 
                 If _From.ToString <> "" AndAlso _IsValid Then
-                    ' _Temporal lists the text boxes already visited, comma-delimited and
+                    ' _VisitedControls lists the text boxes already visited, comma-delimited and
                     ' starting with a comma, e.g. ",txtstart,txtend,". Ranges can chain
                     ' through other calendars, for example A's lower bound is B's box and B's
                     ' is A's. In that case the lookup stops at a box it has already seen
                     ' instead of recursing forever. It is rebuilt before each bound.
-                    _Temporal = New StringBuilder
-                    _Temporal.Append(",")
+                    _VisitedControls = New StringBuilder
+                    _VisitedControls.Append(",")
                     _FromDate = GetFromRangeFromCalendar(Me)
                     If Not IsEmptyDate(_FromDate) AndAlso DateTime.Compare(_Date, _FromDate) < 0 Then
                         If _From.Message.Trim = "" Then
@@ -3487,8 +3487,8 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
                 End If
 
                 If _To.ToString <> "" AndAlso _IsValid Then
-                    _Temporal = New StringBuilder
-                    _Temporal.Append(",")
+                    _VisitedControls = New StringBuilder
+                    _VisitedControls.Append(",")
                     _ToDate = GetToRangeFromCalendar(Me)
                     If Not IsEmptyDate(_ToDate) AndAlso DateTime.Compare(_Date, _ToDate) > 0 Then
                         If _To.Message.Trim = "" Then
@@ -3527,8 +3527,8 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
         ' A missing calendar (Nothing) and an already visited box both give the empty date,
         ' which the caller treats as no bound. Precedence is Today, then a fixed Date, then a
         ' linked Control. The Increment is added in days in each case.
-        If _Calendar IsNot Nothing AndAlso _Temporal.ToString.IndexOf("," & _Calendar.Control.ToLower & ",") = -1 Then
-            _Temporal.Append(_Calendar.Control.ToLower & ",")
+        If _Calendar IsNot Nothing AndAlso _VisitedControls.ToString.IndexOf("," & _Calendar.Control.ToLower & ",") = -1 Then
+            _VisitedControls.Append(_Calendar.Control.ToLower & ",")
             If _Calendar.From.Today Then
                 _Date = DateTime.Today.AddDays(_Calendar.From.Increment)
             ElseIf Not IsEmptyDate(_Calendar.From.Date) Then
@@ -3550,8 +3550,8 @@ Public Class PopCalendar : Inherits System.Web.UI.WebControls.WebControl : Imple
     Private Function GetToRangeFromCalendar(ByVal _Calendar As PopCalendar) As DateTime
         Dim _Date As DateTime
         _Date = Nothing
-        If _Calendar IsNot Nothing AndAlso _Temporal.ToString.IndexOf("," & _Calendar.Control.ToLower & ",") = -1 Then
-            _Temporal.Append(_Calendar.Control.ToLower & ",")
+        If _Calendar IsNot Nothing AndAlso _VisitedControls.ToString.IndexOf("," & _Calendar.Control.ToLower & ",") = -1 Then
+            _VisitedControls.Append(_Calendar.Control.ToLower & ",")
             If _Calendar.To.Today Then
                 _Date = DateTime.Today.AddDays(_Calendar.To.Increment)
             ElseIf Not IsEmptyDate(_Calendar.To.Date) Then
